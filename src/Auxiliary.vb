@@ -617,7 +617,7 @@ Module Auxiliary
 
     End Sub
 
-    Sub ExtractIds(ByRef SF As Shapefile, ByRef Ids() As Long, column As Long)
+    Sub ExtractIds(ByRef SF As Shapefile, ByRef Ids() As Long, Optional column As Long = -1)
 
         Dim Idx As Long
 
