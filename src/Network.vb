@@ -36,7 +36,7 @@ Module Network
         subSF.Close()
 
         'Open groundwater shapefile
-        subSF.Open(mPublics.ProjectPath & "Groundwater.shp")
+        subSF.Open(mPublics.ProjectPath & "GroundWater.shp")
 
         'Check area in groundwater cells
         For i = 0 To subSF.NumShapes - 1
