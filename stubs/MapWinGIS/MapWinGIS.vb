@@ -135,7 +135,7 @@ Namespace MapWinGIS
             m_Filename = dbfFilename
             m_Editing = False
             Try
-                Using reader As New DbfReader(dbfFilename)
+                Using reader As New DbfReader(dbfFilename, Text.Encoding.UTF8)
                     For Each fld As DbfField In reader.Fields
                         m_Fields.Add(MapWinGIS.Field.FromDbf(fld))
                     Next
@@ -655,7 +655,7 @@ Namespace MapWinGIS
 
         Private Function Write(ByVal Attributes As Table) As Boolean
             Try
-                Dim options As New ShapefileWriterOptions(CType(CInt(m_Type), EsriShapeType), Attributes.DbfFields())
+                Dim options As New ShapefileWriterOptions(CType(CInt(m_Type), EsriShapeType), Attributes.DbfFields()) With {.Encoding = Text.Encoding.UTF8}
                 Using writer As ShapefileWriter = EsriShapefile.OpenWrite(m_Filename, options)
                     For i As Integer = 0 To m_Shapes.Count - 1
                         writer.Geometry = m_Shapes(i).ToGeometry()
@@ -663,6 +663,9 @@ Namespace MapWinGIS
                         writer.Write()
                     Next
                 End Using
+                ' Attributes are always UTF-8 here, so the code page file is left out: the
+                ' callers know a shapefile as .shp, .shx and .dbf.
+                IO.File.Delete(IO.Path.ChangeExtension(m_Filename, ".cpg"))
             Catch ex As Exception
                 Return Fail(FileFailed)
             End Try
