@@ -19,26 +19,26 @@ Public Class HYDROGEIOSInterface
     End Sub
 
     Public Sub DisableButtons()
-        btnJunctions.Enabled = False
-        btnAqueducts.Enabled = False
-        btnNetwork.Enabled = False
-        btnIrrigation.Enabled = False
-        btnHRU.Enabled = False
-        btnGroundwater.Enabled = False
+        EnableJobs(False)
     End Sub
 
     Public Sub write_cfg()
         My.Computer.FileSystem.WriteAllText(ProjectPath & "HYDROGEIOS.cfg", CmbAqueduct.Text, False)
     End Sub
 
+    ' Every job button but Check geometry.
+    Private Sub EnableJobs(ByVal Enabled As Boolean)
+        btnJunctions.Enabled = Enabled
+        btnAqueducts.Enabled = Enabled
+        btnNetwork.Enabled = Enabled
+        btnIrrigation.Enabled = Enabled
+        btnHRU.Enabled = Enabled
+        btnGroundwater.Enabled = Enabled
+    End Sub
+
     Private Sub JobDone()
         If EveryWentOK Then
-            btnJunctions.Enabled = True
-            btnAqueducts.Enabled = True
-            btnNetwork.Enabled = True
-            btnIrrigation.Enabled = True
-            btnHRU.Enabled = True
-            btnGroundwater.Enabled = True
+            EnableJobs(True)
         Else
             DisableButtons()
         End If
