@@ -265,7 +265,7 @@ Namespace MapWinGIS
             Return True
         End Function
 
-        Private Function Fail(ByVal ErrorCode As Integer) As Boolean
+        Friend Function Fail(ByVal ErrorCode As Integer) As Boolean
             m_LastError = ErrorCode
             Return False
         End Function
@@ -476,7 +476,6 @@ Namespace MapWinGIS
         Private m_OnDisk As Boolean
         Private m_TableWrites As Integer = -1
         Private m_EditingShapes As Boolean
-        Private m_LastError As Integer
 
         Public ReadOnly Property Filename As String
             Get
@@ -490,10 +489,10 @@ Namespace MapWinGIS
             End Get
         End Property
 
+        ' The table keeps the last error of the shapefile's calls too.
         Public ReadOnly Property LastErrorCode As Integer
             Get
-                If m_LastError = NoError Then Return m_Table.LastErrorCode
-                Return m_LastError
+                Return m_Table.LastErrorCode
             End Get
         End Property
 
@@ -517,8 +516,7 @@ Namespace MapWinGIS
                     m_Shapes.Add(MapWinGIS.Shape.FromGeometry(geometry, m_Type))
                 Next
             Catch ex As Exception
-                m_LastError = FileFailed
-                Return False
+                Return Fail(FileFailed)
             End Try
             m_OnDisk = True
             Return True
@@ -544,7 +542,6 @@ Namespace MapWinGIS
             m_OnDisk = False
             m_TableWrites = -1
             m_EditingShapes = False
-            m_LastError = NoError
             Return True
         End Function
 
@@ -649,8 +646,7 @@ Namespace MapWinGIS
         End Sub
 
         Private Function Fail(ByVal ErrorCode As Integer) As Boolean
-            m_LastError = ErrorCode
-            Return False
+            Return m_Table.Fail(ErrorCode)
         End Function
 
         Private Function Write(ByVal Attributes As Table) As Boolean
