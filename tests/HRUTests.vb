@@ -31,6 +31,19 @@ Public Class HRUTests
     End Sub
 
     <Fact>
+    Public Sub HRUsOpenOneWindowAtATime()
+        Using project As New TestProject
+            Dim form As frmHRU = OpenHRU(project)
+            project.Click(start.btnHRU)
+            Assert.Same(form, HRUfrm)
+            form.Close()
+            project.Click(start.btnHRU)
+            Assert.NotSame(form, HRUfrm)
+            Assert.True(HRUfrm.Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DefineHRUsWritesNothingWithoutAFirstLayer()
         Using project As New TestProject
             Dim form As frmHRU = OpenHRU(project)
