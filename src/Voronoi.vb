@@ -23,7 +23,7 @@ Module Voronoi
         Dim Points() As MapWinGIS.Point
         Dim Cells() As MapWinGIS.Shape
         Dim VorIds() As Double
-        Dim Box As MapWinGIS.Shape
+        Dim Box As MapWinGIS.Shape, Subbasin As MapWinGIS.Shape
         Dim xmin, ymin As Double, xmax, ymax As Double
         Dim i, j, k As Long
         Dim dx, dy, far As Double
@@ -47,9 +47,10 @@ Module Voronoi
         Next
         SF.Open(ProjectPath & "Subbasin.shp")
         For j = 0 To SF.NumShapes - 1
-            For k = 0 To SF.Shape(j).numPoints - 1
-                xmin = Math.Min(xmin, SF.Shape(j).Point(k).x) : xmax = Math.Max(xmax, SF.Shape(j).Point(k).x)
-                ymin = Math.Min(ymin, SF.Shape(j).Point(k).y) : ymax = Math.Max(ymax, SF.Shape(j).Point(k).y)
+            Subbasin = SF.Shape(j)
+            For k = 0 To Subbasin.numPoints - 1
+                xmin = Math.Min(xmin, Subbasin.Point(k).x) : xmax = Math.Max(xmax, Subbasin.Point(k).x)
+                ymin = Math.Min(ymin, Subbasin.Point(k).y) : ymax = Math.Max(ymax, Subbasin.Point(k).y)
             Next
         Next
         SF.Close()
