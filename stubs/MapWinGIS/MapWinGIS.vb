@@ -296,6 +296,7 @@ Namespace MapWinGIS
                         writer.Write()
                     Next
                 End Using
+                IO.File.Delete(IO.Path.ChangeExtension(m_Filename, ".cpg"))
             Catch ex As Exception
                 Return Fail(FileFailed)
             End Try
