@@ -194,6 +194,8 @@ Module Auxiliary
         For Idx = 0 To UBound(Points)
 
             ShapeIdx = Idx
+            Shape = New Shape
+            Shape.Create(ShpfileType.SHP_POINT)
             Shape.InsertPoint(Points(Idx), 0)
             OutSF.EditInsertShape(Shape, ShapeIdx)
 
