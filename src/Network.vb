@@ -466,6 +466,8 @@ Module Network
 
             Next
 
+            .Close()
+
         End With
 
     End Sub
