@@ -290,8 +290,8 @@ Module GWB
         AddFieldDbf(ProjectPath & "Edge.dbf", "edge", edge)
 
         ' ReDim without Preserve refills cell_1 with zeros, so imperm is written as 0 on each
-        ' row. Here i holds the last row index.
-        ReDim cell_1(i)
+        ' row, and on none when no cells share an edge.
+        ReDim cell_1(UBound(edge))
         AddFieldDbf_Int(ProjectPath & "Edge.dbf", "imperm", cell_1)
     End Sub
     ''' <summary>
