@@ -145,6 +145,7 @@ Module GWB
         SFSubBas.Open(ProjectPath & "Subbasin.shp")
         If SFSubBas.NumShapes <= 0 Then
             SFSubBas.Close()
+            SFGWB.Close()
             Exit Sub
         End If
         'Начинаем процесс записи данных
@@ -204,6 +205,7 @@ Module GWB
         SFSubBas.Open(ProjectPath & "Subbasin.shp")
         If SFSubBas.NumShapes <= 0 Then
             SFSubBas.Close()
+            SFGWB.Close()
             Exit Sub
         End If
         'Начинаем процесс записи данных
