@@ -88,6 +88,10 @@ Module GWB
         If (Not SF.StartEditingShapes(True)) Then
             MsgBox("Error start-editing shapefile:" & SF.ErrorMsg(SF.LastErrorCode))
             EveryWentOK = False
+            If ReUse Then MapWinInt.Layers.Add(SF.Filename)
+            SF.Close()
+            If ReUseSpring Then MapWinInt.Layers.Add(ProjectPath & "Spring.shp")
+            If ReUseBorehole Then MapWinInt.Layers.Add(ProjectPath & "Borehole.shp")
             Exit Sub
         End If
         SF.StartEditingTable()
@@ -98,6 +102,10 @@ Module GWB
             If (Not SF.EditCellValue(FldID, i, "Cell " & CStr(i))) Then
                 MsgBox("Error adding shapes:" & SF.ErrorMsg(SF.LastErrorCode))
                 EveryWentOK = False
+                If ReUse Then MapWinInt.Layers.Add(SF.Filename)
+                SF.Close()
+                If ReUseSpring Then MapWinInt.Layers.Add(ProjectPath & "Spring.shp")
+                If ReUseBorehole Then MapWinInt.Layers.Add(ProjectPath & "Borehole.shp")
                 Exit Sub
             End If
         Next i
@@ -108,7 +116,7 @@ Module GWB
             Exit Sub
         End If
 
-        ' The layer is added back only after the edits are saved, and only if it was on the
+        ' The layer is added back after the edits are saved, and only if it was on the
         ' map before.
         If ReUse Then
             MapWinInt.Layers.Add(SF.Filename)
