@@ -215,6 +215,8 @@ Module Network
             ' False and nothing is written.
             MsgBox("Num of rivers <> num of subbasins!", MsgBoxStyle.Exclamation)
             EveryWentOK = False
+            RivSF.Close()
+            subSF.Close()
             Exit Sub
         End If
 
@@ -248,6 +250,8 @@ Module Network
             If Not Found Then
                 MsgBox("The start of a segment is outside of the subbasin!", MsgBoxStyle.Exclamation)
                 EveryWentOK = False
+                RivSF.Close()
+                subSF.Close()
                 Exit Sub
             End If
         Next
