@@ -365,6 +365,7 @@ Module HRU
             If Not error_ Then 'error?
                 MsgBox("Error adding shapes:" & SF.ErrorMsg(SF.LastErrorCode))
                 EveryWentOK = False
+                SF.Close()
                 Exit Sub
             End If
 
