@@ -426,7 +426,7 @@ Module HRU
         Dim CPolygon As New MapWinGIS.Shape
         Dim IdsIdstmp(,) As Long
         Dim Utils As New MapWinGIS.Utils
-        ReDim IdsIdstmp(1, 0)
+        ReDim IdsIdstmp(1, -1)
 
         For i = 0 To UBound(Shapes1)
             For j = 0 To UBound(Shapes2)
@@ -463,7 +463,7 @@ Module HRU
         Dim i As Long, j As Long, k As Long
         Dim CPolygon As New MapWinGIS.Shape
         Dim Utils As New MapWinGIS.Utils
-        Dim IdsIdstmp(2, 0) As Long
+        Dim IdsIdstmp(2, -1) As Long
 
         For i = 0 To UBound(Shapes1)
             For j = 0 To UBound(Shapes2)
