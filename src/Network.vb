@@ -309,12 +309,12 @@ Module Network
     End Sub
 
     ''' <summary>
-    ''' RevesrsDirect True treats the last vertex as upstream, as River.shp is called. False treats
+    ''' ReverseDirect True treats the last vertex as upstream, as River.shp is called. False treats
     ''' the first vertex as upstream, as for Aqueduct.shp. Unmatched ends keep their old node
     ''' values, and with several matches the highest junction row wins.
     ''' </summary>
-    Public Sub BuildTopology(ByVal RivPath As String, ByVal JunctPath As String, ByVal RevesrsDirect As Boolean)
-        'if branch begin with node, then reversdirect is true
+    Public Sub BuildTopology(ByVal RivPath As String, ByVal JunctPath As String, ByVal ReverseDirect As Boolean)
+        'if branch begin with node, then ReverseDirect is true
 
         Dim RiverSF As New MapWinGIS.Shapefile
         Dim JunctSF As New MapWinGIS.Shapefile
@@ -335,7 +335,7 @@ Module Network
             PNum = RiverSF.Shape(i).numPoints
             ' For example, a river digitized A→B→C gets from_node at C and to_node at A when this
             ' is True.
-            If RevesrsDirect = True Then ' if branch begin with node, then reversetrue
+            If ReverseDirect = True Then ' if branch begin with node, then reversetrue
                 StPoint = RiverSF.Shape(i).Point(PNum - 1) '  reverse the begin and end point
                 EndPoint = RiverSF.Shape(i).Point(0)
             Else
@@ -371,19 +371,19 @@ Module Network
         Dim aqSF As New MapWinGIS.Shapefile
         'variables
         Dim i As Long
-        Dim idxCapacColm As Long
+        Dim idxLengthColm As Long
 
         'open aqueduct shapefile
         aqSF.Open(mPublics.ProjectPath & "Aqueduct.shp")
 
         'find length column
         aqSF.StartEditingTable()
-        idxCapacColm = FindColumn(aqSF, "length", True)
+        idxLengthColm = FindColumn(aqSF, "length", True)
 
         'for each aqueduct
         For i = 0 To aqSF.NumShapes - 1
             'write the length into the table
-            aqSF.EditCellValue(idxCapacColm, i, aqSF.Shape(i).Length)
+            aqSF.EditCellValue(idxLengthColm, i, aqSF.Shape(i).Length)
         Next
 
         aqSF.StopEditingTable(True)
@@ -478,17 +478,16 @@ Module Network
 
     ''' <summary>
     ''' Rows are written in a fixed order: river starts and exits (type 0), then irrigation
-    ''' centroids (type 2), then borehole group centres (type 3). DownX carries these type codes,
-    ''' not coordinates.
+    ''' centroids (type 2), then borehole group centres (type 3), each with its code in JunctTypes.
     ''' </summary>
     Public Sub CreateHydroJunctionLayer()
 
         'Generate arrays of river outlets coordinates
-        Dim DownXYPTs() As MapWinGIS.Shape = {}
+        Dim JunctPTs() As MapWinGIS.Shape = {}
         Dim UpXYPTs() As MapWinGIS.Shape = {}
         Dim IrrigPTs() As MapWinGIS.Shape = {}
         Dim BoreGPTs() As MapWinGIS.Shape = {}
-        Dim DownX() As Double = {}
+        Dim JunctTypes() As Double = {}
         Dim UpX() As Double = {}
         Dim UpY() As Double = {}
         Dim RvrIrgX() As Double = {}
@@ -536,41 +535,41 @@ Module Network
 
         'Calculate length of the array
         total = UpX.Length + RvrIrgX.Length + BoreX.Length - 1
-        'Redim the reach outlets array
-        ReDim DownXYPTs(total)
+        'Redim the junction arrays
+        ReDim JunctPTs(total)
         ' For example, 6 river points, 3 irrigation areas and 2 borehole groups give total =
         ' 6+3+2-1 = 10. Then rows 0–5 are type 0, 6–8 type 2 and 9–10 type 3.
-        ReDim DownX(total)
+        ReDim JunctTypes(total)
 
         'Add stream reach start
         For ks = 0 To UBound(UpX)
             'Allocate object
-            DownXYPTs(ks) = New MapWinGIS.Shape
+            JunctPTs(ks) = New MapWinGIS.Shape
             'Add point
-            DownXYPTs(ks) = UpXYPTs(ks)
-            DownX(ks) = 0
+            JunctPTs(ks) = UpXYPTs(ks)
+            JunctTypes(ks) = 0
         Next
         'Add irrigation area
         For ks = UBound(UpX) + 1 To UpX.Length + RvrIrgX.Length - 1
             'Allocate object
-            DownXYPTs(ks) = New MapWinGIS.Shape
+            JunctPTs(ks) = New MapWinGIS.Shape
             'Add point
-            DownXYPTs(ks) = IrrigPTs(ks - UpX.Length)
+            JunctPTs(ks) = IrrigPTs(ks - UpX.Length)
             ' Index ks - UpX.Length maps row 6 back to irrigation point 0 in the example above.
-            DownX(ks) = 2
+            JunctTypes(ks) = 2
         Next
         'Add borehole groups
         For ks = UpX.Length + RvrIrgX.Length To total
             'Allocate object
-            DownXYPTs(ks) = New MapWinGIS.Shape
+            JunctPTs(ks) = New MapWinGIS.Shape
             'Add point
-            DownXYPTs(ks) = BoreGPTs(ks - (UpX.Length + RvrIrgX.Length))
-            DownX(ks) = 3
+            JunctPTs(ks) = BoreGPTs(ks - (UpX.Length + RvrIrgX.Length))
+            JunctTypes(ks) = 3
         Next
 
         'Write shapefile
         Call WriteToSF(mPublics.g_MW1, mPublics.ProjectPath & "HydroJunction.shp", MapWinGIS.ShpfileType.SHP_POINT,
-                      DownXYPTs, "junct_type", DownX)
+                      JunctPTs, "junct_type", JunctTypes)
 
         'Add shapefile fields
         'description
@@ -774,7 +773,7 @@ Module Network
     End Sub
 
     ''' <summary>
-    ''' Takes the last vertex of each shape as its start, matching BuildTopology with RevesrsDirect
+    ''' Takes the last vertex of each shape as its start, matching BuildTopology with ReverseDirect
     ''' True.
     ''' </summary>
     Public Sub GetStartPoints(ByRef SF As MapWinGIS.Shapefile, ByRef Pshapes() As MapWinGIS.Shape,
@@ -821,14 +820,14 @@ Module Network
         ' segment starts from. Precondition: Xlist and Ylist hold exactly one start point per
         ' shape on entry.
         Dim CPoint As New MapWinGIS.Point
-        Dim i As Long, j As Long, InListCount As Long, OutListCout As Long
+        Dim i As Long, j As Long, InListCount As Long, OutListCount As Long
         Dim Found As Boolean
 
         'Catch current list dimensions
         InListCount = SF.NumShapes
         ' The append positions for shapes and coordinates are tracked separately, since only
         ' InListCount assumes the coordinate lists have NumShapes entries.
-        OutListCout = Pshapes.Length
+        OutListCount = Pshapes.Length
 
         'Loop trough every shape
         For i = 0 To SF.NumShapes - 1
@@ -857,22 +856,22 @@ Module Network
 
                 ' Arrays grow by one per exit found, so exits follow the start points in river
                 ' order.
-                ReDim Preserve Pshapes(OutListCout)
+                ReDim Preserve Pshapes(OutListCount)
                 ReDim Preserve Xlist(InListCount)
                 ReDim Preserve Ylist(InListCount)
 
                 'Allocate object
-                Pshapes(OutListCout) = New MapWinGIS.Shape
+                Pshapes(OutListCount) = New MapWinGIS.Shape
                 'Create geometry
-                Pshapes(OutListCout).Create(MapWinGIS.ShpfileType.SHP_POINT)
+                Pshapes(OutListCount).Create(MapWinGIS.ShpfileType.SHP_POINT)
                 'Add point to shape
-                Pshapes(OutListCout).InsertPoint(CPoint, Pshapes(OutListCout).numPoints)
+                Pshapes(OutListCount).InsertPoint(CPoint, Pshapes(OutListCount).numPoints)
                 'Add coordinates to list
                 Xlist(InListCount) = CPoint.x
                 Ylist(InListCount) = CPoint.y
                 'Increase dimension
                 InListCount = InListCount + 1
-                OutListCout = OutListCout + 1
+                OutListCount = OutListCount + 1
 
             End If
 
