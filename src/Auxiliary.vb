@@ -613,7 +613,6 @@ Module Auxiliary
 
         ReDim Shapes(SF.NumShapes - 1)
         For Idx = 0 To SF.NumShapes - 1
-            Shapes(Idx) = New Shape
             Shapes(Idx) = SF.Shape(Idx)
         Next
 

@@ -403,7 +403,6 @@ Module HRU
                 If Utils.Area(CPolygon) > 0 Then
                     k = UBound(Shapes) + 1
                     ReDim Preserve Shapes(k)
-                    Shapes(k) = New MapWinGIS.Shape
                     ReDim Preserve IdsIds(k)
                     Shapes(k) = CPolygon
                     ' The combined code is a sum, so it stays decodable only while each layer's id
@@ -434,7 +433,6 @@ Module HRU
                 If Utils.Area(CPolygon) > 0 Then
                     k = UBound(Shapes) + 1
                     ReDim Preserve Shapes(k)
-                    Shapes(k) = New MapWinGIS.Shape
                     ' ReDim Preserve can only resize the last dimension, so ids are gathered with
                     ' the piece index last and transposed into IdsIds(row, column) at the end.
                     ReDim Preserve IdsIdstmp(1, k)
@@ -471,7 +469,6 @@ Module HRU
                 If Utils.Area(CPolygon) > 0 Then
                     k = UBound(Shapes) + 1
                     ReDim Preserve Shapes(k)
-                    Shapes(k) = New MapWinGIS.Shape
                     ' Same layout as in SpatialOp2Ids: the piece index is last so ReDim Preserve
                     ' can grow it.
                     ReDim Preserve IdsIdstmp(2, k)
@@ -588,7 +585,6 @@ Module HRU
                         TmpSegSoilLen(2, k) = l
 
                         ReDim Preserve tmpShapes(k)
-                        tmpShapes(k) = New MapWinGIS.Shape
                         tmpShapes(k) = LineShapes(j)
                     End If
                 Next

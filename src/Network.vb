@@ -543,16 +543,12 @@ Module Network
 
         'Add stream reach start
         For ks = 0 To UBound(UpX)
-            'Allocate object
-            JunctPTs(ks) = New MapWinGIS.Shape
             'Add point
             JunctPTs(ks) = UpXYPTs(ks)
             JunctTypes(ks) = 0
         Next
         'Add irrigation area
         For ks = UBound(UpX) + 1 To UpX.Length + RvrIrgX.Length - 1
-            'Allocate object
-            JunctPTs(ks) = New MapWinGIS.Shape
             'Add point
             JunctPTs(ks) = IrrigPTs(ks - UpX.Length)
             ' Index ks - UpX.Length maps row 6 back to irrigation point 0 in the example above.
@@ -560,8 +556,6 @@ Module Network
         Next
         'Add borehole groups
         For ks = UpX.Length + RvrIrgX.Length To total
-            'Allocate object
-            JunctPTs(ks) = New MapWinGIS.Shape
             'Add point
             JunctPTs(ks) = BoreGPTs(ks - (UpX.Length + RvrIrgX.Length))
             JunctTypes(ks) = 3
@@ -906,7 +900,6 @@ Module Network
             SF.Open(RivSegmPath)
 
             'Get only the first polyline geometry
-            OnePolPts(0) = New MapWinGIS.Shape
             ' This segment only lets WriteToSF create the file with one row and the leak_cf field.
             ' It is deleted below once all fields exist, so a new layer ends up with no shapes.
             OnePolPts(0) = SF.Shape(0)
