@@ -57,11 +57,9 @@ Module Auxiliary
                 Layers(g_MapWin.GetOCX.LayerPosition(lyr.Handle)) = lyr
             Next
 
-            Dim sf As MapWinGIS.Shapefile
             For i As Integer = 0 To Layers.Length - 1
                 lyr = Layers(i)
                 If (lyr.LayerType = layertype) Then
-                    sf = lyr.GetObject()
                     cmbx.Items.Add(lyr.Name())
                 End If
             Next
@@ -102,7 +100,7 @@ Module Auxiliary
         Dim pfield As Long
         Dim basefic As String = System.IO.Path.GetFileNameWithoutExtension(SFfileName)
 
-        Dim ueFichierSF As String = System.IO.Path.GetDirectoryName(SFfileName) & "\" & basefic
+        Dim SFDirBase As String = System.IO.Path.GetDirectoryName(SFfileName) & "\" & basefic
         Dim ShapeIdx As Long
 
         ' Unloading must come before the backup and CreateNew so the host no longer holds the
@@ -111,10 +109,10 @@ Module Auxiliary
         Dim WasLoaded As Boolean = UnloadLayer(MapWinInt, basefic)
 
         ' BackupShapefile expects the directory plus base name with no extension, which is why
-        ' ueFichierSF is built from GetDirectoryName and the base name.
-        BackupShapefile(ueFichierSF)
+        ' SFDirBase is built from GetDirectoryName and the base name.
+        BackupShapefile(SFDirBase)
 
-        If Not OutSF.CreateNew(ueFichierSF & ".shp", SFtype) Then
+        If Not OutSF.CreateNew(SFDirBase & ".shp", SFtype) Then
             MsgBox("Error creating new shapefile:" & OutSF.ErrorMsg(OutSF.LastErrorCode))
             Exit Sub
         End If
@@ -165,14 +163,14 @@ Module Auxiliary
         Dim Shape As Shape = New Shape
         Dim basefic As String = System.IO.Path.GetFileNameWithoutExtension(SFfileName)
 
-        Dim ueFichierSF As String = System.IO.Path.GetDirectoryName(SFfileName) & "\" & basefic
+        Dim SFDirBase As String = System.IO.Path.GetDirectoryName(SFfileName) & "\" & basefic
         Dim ShapeIdx As Long
 
         Dim WasLoaded As Boolean = UnloadLayer(MapWinInt, basefic)
 
-        BackupShapefile(ueFichierSF)
+        BackupShapefile(SFDirBase)
 
-        If Not OutSF.CreateNew(ueFichierSF & ".shp", MapWinGIS.ShpfileType.SHP_POINT) Then
+        If Not OutSF.CreateNew(SFDirBase & ".shp", MapWinGIS.ShpfileType.SHP_POINT) Then
             MsgBox("Error creating new shapefile:" & OutSF.ErrorMsg(OutSF.LastErrorCode))
             Exit Sub
         End If

@@ -60,11 +60,6 @@ Namespace MapWindow.Interfaces
         Public Property Name As String
         Public Property FileName As String
         Public Property LayerType As eLayerType
-        Friend Shapefile As MapWinGIS.Shapefile
-
-        Public Function GetObject() As Object
-            Return Shapefile
-        End Function
     End Class
 
     ''' <summary>
@@ -142,7 +137,7 @@ Namespace MapWindow.Interfaces
             Dim sf As New MapWinGIS.Shapefile
             Path = Path.Replace("\", "/")
             If Not sf.Open(Path) Then Return Nothing
-            Dim lyr As New Layer With {.Handle = m_NextHandle, .Name = IO.Path.GetFileNameWithoutExtension(Path), .FileName = Path, .Shapefile = sf}
+            Dim lyr As New Layer With {.Handle = m_NextHandle, .Name = IO.Path.GetFileNameWithoutExtension(Path), .FileName = Path}
             Select Case sf.ShapefileType
                 Case MapWinGIS.ShpfileType.SHP_POINT : lyr.LayerType = eLayerType.PointShapefile
                 Case MapWinGIS.ShpfileType.SHP_POLYLINE : lyr.LayerType = eLayerType.LineShapefile
