@@ -79,7 +79,7 @@ Module GWB
         Layer = System.IO.Path.GetFileNameWithoutExtension(SF.Filename)
         ReUse = UnloadLayer(MapWinInt, Layer) 'Проверяем выгружен ли слой, если нет выгружаем и запоминаем
         CalcCentrDist(SF)
-        CalulateArea(SF)
+        CalculateArea(SF)
         CalcCommonEdge(SF)
 
         'Начинаем запись данных в таблицу
@@ -308,7 +308,7 @@ Module GWB
     ''' Writes each cell's area and centroid coordinates, in the shapefile's coordinate units,
     ''' as columns of GroundWater.dbf.
     ''' </summary>
-    Private Sub CalulateArea(ByRef SF As MapWinGIS.Shapefile)
+    Private Sub CalculateArea(ByRef SF As MapWinGIS.Shapefile)
         Dim area() As Double
         Dim x() As Double = Nothing
         Dim y() As Double = Nothing
@@ -317,7 +317,6 @@ Module GWB
         Dim mUtils As New MapWinGIS.Utils
         Dim pnt As New MapWinGIS.Point
         Dim i As Long
-        ReDim area(-1)
 
         ReDim area(SF.NumShapes - 1)
         ReDim x(SF.NumShapes - 1)
