@@ -200,7 +200,7 @@ Module HRU
         Dim Area() As Double
         Dim EmptyValues() As Double
 
-        Dim i As Long, layCnt As Long, error_ As Boolean
+        Dim i As Long, layCnt As Long
         Dim nn As Long
 
         ReDim LayerShapes(-1)
@@ -361,8 +361,7 @@ Module HRU
         ' NewLayerIds.
         For nn = 0 To SF.NumShapes - 1
 
-            error_ = SF.EditCellValue(ColumnIndex, CInt(nn), CObj(Desc(nn)))
-            If Not error_ Then 'error?
+            If Not SF.EditCellValue(ColumnIndex, nn, Desc(nn)) Then
                 MsgBox("Error adding shapes:" & SF.ErrorMsg(SF.LastErrorCode))
                 EveryWentOK = False
                 SF.Close()
