@@ -78,7 +78,7 @@ Module HRU
         SF.Open(SubbasinPath)
         ExtractShapes(SF, SubShapes)
         ExtractIds(SF, SubIds, -1)
-        SpatialOp2Ids(HRUShapes, HRUIds, SubShapes, SubIds, 1, SubHRUShapes, SubHRUIds)
+        SpatialOp2Ids(HRUShapes, HRUIds, SubShapes, SubIds, MapWinGIS.PolygonOperation.INTERSECTION_OPERATION, SubHRUShapes, SubHRUIds)
         SF.Close()
 
         ReDim Values(UBound(SubHRUIds, 1))
@@ -111,7 +111,7 @@ Module HRU
         SF.Open(GroundPath)
         ExtractShapes(SF, GroundShapes)
         ExtractIds(SF, GroundIds, -1)
-        SpatialOp3Ids(SubHRUShapes, SubHRUIds, GroundShapes, GroundIds, 1, SubGroundShapes, SubGroundIds)
+        SpatialOp3Ids(SubHRUShapes, SubHRUIds, GroundShapes, GroundIds, MapWinGIS.PolygonOperation.INTERSECTION_OPERATION, SubGroundShapes, SubGroundIds)
         SF.Close()
 
         ReDim Values(UBound(SubGroundIds, 1))
@@ -252,7 +252,7 @@ Module HRU
             SF.Open(LayerPath(2))
             ExtractShapes(SF, AddShapes2)
             ExtractIds(SF, AddIds2, 0)
-            SpatialOpEnc(LayerShapes1, LayerIds1, AddShapes2, AddIds2, 1, 2, LayerShapes2, LayerIds2)
+            SpatialOpEnc(LayerShapes1, LayerIds1, AddShapes2, AddIds2, MapWinGIS.PolygonOperation.INTERSECTION_OPERATION, 2, LayerShapes2, LayerIds2)
             SF.Close()
 
             i = HRUfrm.CmbLayer3.SelectedIndex
@@ -262,7 +262,7 @@ Module HRU
                 SF.Open(LayerPath(3))
                 ExtractShapes(SF, AddShapes3)
                 ExtractIds(SF, AddIds3, 0)
-                SpatialOpEnc(LayerShapes2, LayerIds2, AddShapes3, AddIds3, 1, 3, LayerShapes3, LayerIds3)
+                SpatialOpEnc(LayerShapes2, LayerIds2, AddShapes3, AddIds3, MapWinGIS.PolygonOperation.INTERSECTION_OPERATION, 3, LayerShapes3, LayerIds3)
                 SF.Close()
 
                 i = HRUfrm.CmbLayer4.SelectedIndex
@@ -272,7 +272,7 @@ Module HRU
                     SF.Open(LayerPath(4))
                     ExtractShapes(SF, AddShapes4)
                     ExtractIds(SF, AddIds4, 0)
-                    SpatialOpEnc(LayerShapes3, LayerIds3, AddShapes4, AddIds4, 1, 4, LayerShapes4, LayerIds4)
+                    SpatialOpEnc(LayerShapes3, LayerIds3, AddShapes4, AddIds4, MapWinGIS.PolygonOperation.INTERSECTION_OPERATION, 4, LayerShapes4, LayerIds4)
                     SF.Close()
 
                     i = HRUfrm.CmbLayer5.SelectedIndex
@@ -282,7 +282,7 @@ Module HRU
                         SF.Open(LayerPath(5))
                         ExtractShapes(SF, AddShapes5)
                         ExtractIds(SF, AddIds5, 0)
-                        SpatialOpEnc(LayerShapes4, LayerIds4, AddShapes5, AddIds5, 1, 5, NewLayerShapes, NewLayerIds)
+                        SpatialOpEnc(LayerShapes4, LayerIds4, AddShapes5, AddIds5, MapWinGIS.PolygonOperation.INTERSECTION_OPERATION, 5, NewLayerShapes, NewLayerIds)
                         SF.Close()
 
                     Else

@@ -71,7 +71,7 @@ Module Voronoi
                     Dim midX As Double = (Points(j).x + Points(k).x) / 2, midY As Double = (Points(j).y + Points(k).y) / 2
                     Dim len As Double = Math.Sqrt(dx ^ 2 + dy ^ 2)
                     dx = dx / len * far : dy = dy / len * far
-                    Cells(j) = Utils.ClipPolygon(1, Cells(j), MakePolygon(
+                    Cells(j) = Utils.ClipPolygon(MapWinGIS.PolygonOperation.INTERSECTION_OPERATION, Cells(j), MakePolygon(
                         New Double() {midX + dy, midX - dy, midX - dy + dx, midX + dy + dx},
                         New Double() {midY - dx, midY + dx, midY + dx + dy, midY - dx + dy}))
                 End If
@@ -135,7 +135,7 @@ Module Voronoi
         Auxiliary.ExtractShapes(VorSubShapefile, SubbasinShapes)
         Auxiliary.ExtractIds(VorSubShapefile, SubbasinIDs)
         VorSubShapefile.Close()
-        Call HRU.SpatialOp2Ids(VorShapes, VorIds, SubbasinShapes, SubbasinIDs, 1, VorSubShapes, VorSubNetIDs)
+        Call HRU.SpatialOp2Ids(VorShapes, VorIds, SubbasinShapes, SubbasinIDs, MapWinGIS.PolygonOperation.INTERSECTION_OPERATION, VorSubShapes, VorSubNetIDs)
         ' One buffer is reused for all three fields, one entry per row of the id table.
         ReDim VorSubShpFldIDs(UBound(VorSubNetIDs))
         For row = 0 To UBound(VorSubNetIDs)
