@@ -10,7 +10,7 @@ End Structure
 
 Module Voronoi
 
-    Public Declare Function c Lib "Voronoi.dll" Alias "Voronoi" (ByVal Points() As MWHYDROGEIOS.Tpoint, ByVal Bounds() As Double, ByVal npoints As Integer, ByRef Lines() As MWHYDROGEIOS.Tline) As Integer
+    Public Declare Function ComputeVoronoi Lib "Voronoi.dll" Alias "Voronoi" (ByVal Points() As MWHYDROGEIOS.Tpoint, ByVal Bounds() As Double, ByVal npoints As Integer, ByRef Lines() As MWHYDROGEIOS.Tline) As Integer
 
     ''' <summary>
     ''' One cell per point of the layer chosen in Voronoifrm, in point order: the box that holds the
