@@ -160,7 +160,7 @@ Module Auxiliary
         Dim OutSF As Shapefile = New Shapefile
         Dim NewField As Field = New Field
         Dim pfield As Long
-        Dim Shape As Shape = New Shape
+        Dim Shape As Shape
         Dim basefic As String = System.IO.Path.GetFileNameWithoutExtension(SFfileName)
 
         Dim SFDirBase As String = System.IO.Path.GetDirectoryName(SFfileName) & "\" & basefic
